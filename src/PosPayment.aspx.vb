@@ -32,11 +32,11 @@ Partial Class Common_PosPayment
 
             Dim Provider As String
             If (dtGateways.Rows.Count > 0) Then
-                ResponseDataDict.Add("MerchantId", (dtGateways(0).Item("PGC_MERCHANTKEY") & ""))
-                ResponseDataDict.Add("SecurityToken", (dtGateways(0).Item("PGC_HASHKEY") & ""))
-                ResponseDataDict.Add("PostUrl", (dtGateways(0).Item("PGC_SENTURL") & ""))
-                ResponseDataDict.Add("PosProvider", (dtGateways(0).Item("PGC_SERVICEPROVIDER") & ""))
-                Provider = CStr(dtGateways(0).Item("PGC_SERVICEPROVIDER") & "")
+                ResponseDataDict.Add("MerchantId", (dtGateways.Rows(0).Item("PGC_MERCHANTKEY") & ""))
+                ResponseDataDict.Add("SecurityToken", (dtGateways.Rows(0).Item("PGC_HASHKEY") & ""))
+                ResponseDataDict.Add("PostUrl", (dtGateways.Rows(0).Item("PGC_SENTURL") & ""))
+                ResponseDataDict.Add("PosProvider", (dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""))
+                Provider = CStr(dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & "")
             Else
                 Throw New Exception("Payment Gateway configuration not found")
             End If
@@ -92,12 +92,12 @@ Partial Class Common_PosPayment
 
             Dim Provider As String
             If (dtGateways.Rows.Count > 0) Then
-                ResponseDataDict.Add("MerchantId", (dtGateways(0).Item("PGC_MERCHANTKEY") & ""))
-                ResponseDataDict.Add("SecurityToken", (dtGateways(0).Item("PGC_HASHKEY") & ""))
-                ResponseDataDict.Add("PostUrl", (dtGateways(0).Item("PGC_SENTURL") & ""))
-                ResponseDataDict.Add("PosProvider", (dtGateways(0).Item("PGC_SERVICEPROVIDER") & ""))
-                Provider = CStr(dtGateways(0).Item("PGC_SERVICEPROVIDER") & "")
-                swCode = CStr(dtGateways(0).Item("SW_CODE") & "")
+                ResponseDataDict.Add("MerchantId", (dtGateways.Rows(0).Item("PGC_MERCHANTKEY") & ""))
+                ResponseDataDict.Add("SecurityToken", (dtGateways.Rows(0).Item("PGC_HASHKEY") & ""))
+                ResponseDataDict.Add("PostUrl", (dtGateways.Rows(0).Item("PGC_SENTURL") & ""))
+                ResponseDataDict.Add("PosProvider", (dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""))
+                Provider = CStr(dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & "")
+                swCode = CStr(dtGateways.Rows(0).Item("SW_CODE") & "")
             Else
                 Throw New Exception("Payment Gateway configuration not found")
             End If
@@ -168,11 +168,11 @@ Partial Class Common_PosPayment
 
             Dim Provider As String
             If (dtGateways.Rows.Count > 0) Then
-                ResponseDataDict.Add("MerchantId", (dtGateways(0).Item("PGC_MERCHANTKEY") & ""))
-                ResponseDataDict.Add("SecurityToken", (dtGateways(0).Item("PGC_HASHKEY") & ""))
-                ResponseDataDict.Add("PostUrl", (dtGateways(0).Item("PGC_SENTURL") & ""))
-                ResponseDataDict.Add("PosProvider", (dtGateways(0).Item("PGC_SERVICEPROVIDER") & ""))
-                Provider = CStr(dtGateways(0).Item("PGC_SERVICEPROVIDER") & "")
+                ResponseDataDict.Add("MerchantId", (dtGateways.Rows(0).Item("PGC_MERCHANTKEY") & ""))
+                ResponseDataDict.Add("SecurityToken", (dtGateways.Rows(0).Item("PGC_HASHKEY") & ""))
+                ResponseDataDict.Add("PostUrl", (dtGateways.Rows(0).Item("PGC_SENTURL") & ""))
+                ResponseDataDict.Add("PosProvider", (dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""))
+                Provider = CStr(dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & "")
             Else
                 Throw New Exception("Payment Gateway configuration not found")
             End If
