@@ -35,7 +35,6 @@ Namespace Cylaza.Sysatro.CAS.Core
                         response = reader.ReadToEnd()
                     End Using
                 End If
-                AddToLogFile("Request to " & url & " failed", ex, "", "")
                 Return False
             End Try
         End Function
