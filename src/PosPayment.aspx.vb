@@ -51,6 +51,9 @@ Partial Class Common_PosPayment
             Select Case Provider
                 Case "PINELABS"
                     ResponseDataDict = Common_PosPayment.PaymentRequest_PineLabs(ResponseDataDict)
+                    If (ResponseDataDict("Status") = "Initiated") Then
+                        paymentBLL.UpdateTransactionReference(details.OpcKey, ResponseDataDict("TransRefId"))
+                    End If
             End Select
 
             ResponseDataDict.Remove("SecurityToken")

@@ -61,6 +61,11 @@ Public Class PosPaymentTests
         Assert.Equal(DBNull.Value, Payment(started("TransId"))(0))
 
         Client.GetStringAsync("/PineLabs.ashx/Terminal/Pay?ref=" & started("TransRefId") & "&mode=UPI").Wait()
+        Dim other As Dictionary(Of String, String) = CallMethod(Client, "PaymentRequest", Bill(pgId, "5000"))
+        other("TransRefId") = started("TransRefId")
+        CallMethod(Client, "PaymentStatus", Transaction(pgId, other))
+        Assert.Equal(DBNull.Value, Payment(other("TransId"))(0))
+
         Dim answer As Dictionary(Of String, String) = CallMethod(Client, "PaymentStatus", Transaction(pgId, started))
         Assert.Equal("Success", answer("Status"))
         Assert.Equal("UPI", answer("PaymentMode"))
@@ -94,6 +99,6 @@ Public Class PosPaymentTests
         started("TransRefId") = "1"
         Assert.Equal("Transaction Not Found", CallMethod(Client, "CancelPayment", Transaction(pgId, started))("Status"))
         Assert.Equal("Invalid Transaction", CallMethod(Client, "PaymentStatus", Transaction(pgId, started))("Status"))
-        Assert.Equal(False, Payment(started("TransId"))(0))
+        Assert.Equal(DBNull.Value, Payment(started("TransId"))(0))
     End Sub
 End Class

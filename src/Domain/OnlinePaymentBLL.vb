@@ -24,10 +24,22 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return details
         End Function
 
+        ''' <summary>Keeps the gateway's reference of the uploaded bill on the payment, which links the two.</summary>
+        Public Sub UpdateTransactionReference(ByVal orderId As Long, ByVal transRefId As String)
+            Using con As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("CAS").ConnectionString),
+                  cmd As New NpgsqlCommand("UPDATE online_payment SET opc_pg_receipt_no = @ReceiptNo, opc_updated = now() WHERE opc_key = @OrderId", con)
+                cmd.Parameters.AddWithValue("ReceiptNo", transRefId)
+                cmd.Parameters.AddWithValue("OrderId", orderId)
+                con.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
+
+        ''' <summary>Records the gateway's answer on the payment that holds this reference and gateway.</summary>
         Public Sub UpdateOnlinePayment(ByVal pgInfo As PGInfo, ByVal responseInfo As PaymentResponseInfo)
             Using con As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("CAS").ConnectionString),
-                  cmd As New NpgsqlCommand("UPDATE online_payment SET opc_pgc_slno = @GatewayId, opc_response_status = @Status, opc_response_message = @Message, " &
-                                           "opc_pg_transaction_id = @PGTransactionId, opc_payment_mode = @PaymentMode, opc_pg_receipt_no = @ReceiptNo, opc_updated = now() WHERE opc_key = @OrderId", con)
+                  cmd As New NpgsqlCommand("UPDATE online_payment SET opc_response_status = @Status, opc_response_message = @Message, opc_pg_transaction_id = @PGTransactionId, " &
+                                           "opc_payment_mode = @PaymentMode, opc_updated = now() WHERE opc_key = @OrderId AND opc_pg_receipt_no = @ReceiptNo AND opc_pgc_slno = @GatewayId", con)
                 cmd.Parameters.AddWithValue("GatewayId", pgInfo.GatewayId)
                 cmd.Parameters.AddWithValue("Status", responseInfo.ResponseStatus)
                 cmd.Parameters.AddWithValue("Message", DbValue(responseInfo.ResponseMessage))
