@@ -36,7 +36,7 @@ Partial Class Common_PosPayment
                 ResponseDataDict.Add("SecurityToken", (dtGateways.Rows(0).Item("PGC_HASHKEY") & ""))
                 ResponseDataDict.Add("PostUrl", (dtGateways.Rows(0).Item("PGC_SENTURL") & ""))
                 ResponseDataDict.Add("PosProvider", (dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""))
-                Provider = CStr(dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & "")
+                Provider = dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""
             Else
                 Throw New Exception("Payment Gateway configuration not found")
             End If
@@ -99,8 +99,8 @@ Partial Class Common_PosPayment
                 ResponseDataDict.Add("SecurityToken", (dtGateways.Rows(0).Item("PGC_HASHKEY") & ""))
                 ResponseDataDict.Add("PostUrl", (dtGateways.Rows(0).Item("PGC_SENTURL") & ""))
                 ResponseDataDict.Add("PosProvider", (dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""))
-                Provider = CStr(dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & "")
-                swCode = CStr(dtGateways.Rows(0).Item("SW_CODE") & "")
+                Provider = dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""
+                swCode = dtGateways.Rows(0).Item("SW_CODE") & ""
             Else
                 Throw New Exception("Payment Gateway configuration not found")
             End If
@@ -125,7 +125,7 @@ Partial Class Common_PosPayment
 
                         pgInfo.GatewayId = paramData("pgId")
                         responseInfo.OrderId = paramData("transId")
-                        responseInfo.ResponseStatus = If(ResponseDataDict("Status") = "Success", True, False)
+                        responseInfo.ResponseStatus = (ResponseDataDict("Status") = "Success")
                         responseInfo.ResponseMessage = ResponseDataDict("ResponseMsg")
                         responseInfo.PGTransactionId = ResponseDataDict("TransactionLogId")
                         responseInfo.OrderInfo2 = ResponseDataDict("PaymentMode")
@@ -175,7 +175,7 @@ Partial Class Common_PosPayment
                 ResponseDataDict.Add("SecurityToken", (dtGateways.Rows(0).Item("PGC_HASHKEY") & ""))
                 ResponseDataDict.Add("PostUrl", (dtGateways.Rows(0).Item("PGC_SENTURL") & ""))
                 ResponseDataDict.Add("PosProvider", (dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""))
-                Provider = CStr(dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & "")
+                Provider = dtGateways.Rows(0).Item("PGC_SERVICEPROVIDER") & ""
             Else
                 Throw New Exception("Payment Gateway configuration not found")
             End If
