@@ -157,7 +157,6 @@ Partial Class Common_PosPayment
         Dim ResponseDataDict As New Dictionary(Of String, String)
         Dim Gf As New GenFunction
         Try
-            Dim paymentBLL As New OnlinePaymentBLL
             Dim portalUserBLL As New PortalUserBLL
             Dim details As New OnlinePaymentDto
             Dim dtGateways As DataTable
@@ -211,10 +210,9 @@ Partial Class Common_PosPayment
 
 #Region "Pine Labs"
     Public Shared Function PaymentRequest_PineLabs(ByVal paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
-        Dim ResponseDataDict As New Dictionary(Of String, String)
         Dim Gf As New GenFunction
         Try
-            Dim request As New PineLabPayRequest, response As New PineLabPayResponse
+            Dim request As New PineLabPayRequest, response As PineLabPayResponse
 
             With request
                 .TransactionNumber = paramData("TransId")
@@ -275,10 +273,9 @@ Partial Class Common_PosPayment
     End Function
 
     Public Shared Function PaymentStatus_PineLabs(ByVal paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
-        Dim ResponseDataDict As New Dictionary(Of String, String)
         Dim Gf As New GenFunction
         Try
-            Dim request As New PineLabStatusRequest, response As New PineLabStatusResponse
+            Dim request As New PineLabStatusRequest, response As PineLabStatusResponse
 
             With request
                 .MerchantStorePosCode = paramData("PosStoreCode")
@@ -373,10 +370,9 @@ Partial Class Common_PosPayment
     End Function
 
     Public Shared Function PaymentCancel_PineLabs(ByVal paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
-        Dim ResponseDataDict As New Dictionary(Of String, String)
         Dim Gf As New GenFunction
         Try
-            Dim request As New PineLabCancelRequest, response As New PineLabCancelResponse
+            Dim request As New PineLabCancelRequest, response As PineLabCancelResponse
 
             With request
                 .MerchantStorePosCode = paramData("PosStoreCode")
